@@ -153,7 +153,7 @@ Public Class mclsEOSCDTests
         Register(eoscd, 1, 1, 1, JAN_A)
         Register(eoscd, 1, 2, 5, JAN_A)
         Register(eoscd, 1, 1, 2, JAN_B)
-        Exec("UPDATE EOSCD SET SETDATE = 20200101, HENDATE = 20200102", 907)
+        Exec("UPDATE EOSCD SET SETDATE = 20200101, HENDATE = 20200102 WHERE KAISYA = @KAISYA", 907)
         Dim strSQL As String = ""
         eoscd.mintTenpo_S = 1 : eoscd.mintTenpo = 3 : eoscd.mlngJAN = JAN_A
 
