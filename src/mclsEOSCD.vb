@@ -109,7 +109,7 @@ Public Class mclsEOSCD
             FncEOSCD_Auto_Get = 1   '　ERROR 無し　１
         End If
 
-        drdMate.Close()
+        drdMate?.Close()
         Exit Function
     End Function
     ''' <summary>
@@ -367,7 +367,7 @@ Public Class mclsEOSCD
             End With
         End If
 
-        drdMate.Close()
+        drdMate?.Close()
         Exit Function
     End Function
 
@@ -406,7 +406,7 @@ Public Class mclsEOSCD
             End With
         End If
 
-        drdMate.Close()
+        drdMate?.Close()
         Exit Function
     End Function
 
@@ -445,7 +445,7 @@ Public Class mclsEOSCD
             End With
         End If
 
-        drdMate.Close()
+        drdMate?.Close()
         Exit Function
     End Function
 
@@ -786,7 +786,7 @@ Public Class mclsEOSCD
         Finally
         End Try
 
-        If drdMate.IsClosed = False Then
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then
             drdMate.Close()
         End If
 

@@ -237,5 +237,11 @@ Public Class mclsEOSCDTests
         Assert.False(eoscd.fncSQL_DataTable_EXEC("SELECT NO_SUCH_COLUMN FROM EOSCD"))
 
         Assert.Contains("ERROR clsEOSCD, SQL:SELECT NO_SUCH_COLUMN FROM EOSCD", ReadLog().Substring(strLog.Length))
+
+        'The first queries of an object whose connection is not open fail before any reader exists.
+        Dim eoscdClosed As New mclsEOSCD
+        Assert.Equal(1L, eoscdClosed.FncEOSCD_Auto_Get())
+        Assert.False(eoscdClosed.fncEoscd_Check())
+        Assert.False(eoscdClosed.fncSQL_DataTable_Index_Get(New DataTable))
     End Sub
 End Class
