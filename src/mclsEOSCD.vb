@@ -75,7 +75,6 @@ Public Class mclsEOSCD
         Dim blnResults As Boolean
         FncEOSCD_Auto_Get = 0 ' **  戻り値
         Dim strSQL As String = ""             '編集されたＳＱＬ文
-        Dim strProc As String = mstrPGMID '処理ステータス
 
         blnResults = False
 
@@ -118,7 +117,6 @@ Public Class mclsEOSCD
     ''' values.
     ''' </summary>
     Public Function PrepareColumNameEoscd() As Integer
-        Dim functionReturnValue As Integer = 0
         Dim strSQL As String = ""
         Dim dtb As New DataTable
         Dim dtb1 As New DataTable
@@ -205,11 +203,10 @@ Public Class mclsEOSCD
             Return 1
         End If
 
-        Return functionReturnValue
+        Return 0
     End Function
     Public Sub sub店間マージ_SQL(ByRef strSQL As String, strwhere As String)
         Dim pMsys As DateTime
-        pMsys = New DateTime
         pMsys = Now
         ' This edits the member string in place. After the first call "C.TENPO" is gone, so a
         ' later call keeps the first store number. Run PrepareColumNameEoscd again before each
@@ -341,7 +338,6 @@ Public Class mclsEOSCD
     Public Function fncEoscd_Check() As Boolean
 
         Dim strSQL As String = ""             '編集されたＳＱＬ文
-        Dim strProc As String = mstrPGMID '処理ステータス
 
         fncEoscd_Check = False
 
@@ -379,7 +375,6 @@ Public Class mclsEOSCD
     Public Function fnc仕入単品_get() As Boolean
 
         Dim strSQL As String = ""             '編集されたＳＱＬ文
-        Dim strProc As String = mstrPGMID '処理ステータス
 
         fnc仕入単品_get = False
 
@@ -418,7 +413,6 @@ Public Class mclsEOSCD
     Public Function fnc仕入単品CD_get() As Boolean
 
         Dim strSQL As String = ""             '編集されたＳＱＬ文
-        Dim strProc As String = mstrPGMID '処理ステータス
 
         fnc仕入単品CD_get = False
 
@@ -490,10 +484,7 @@ Public Class mclsEOSCD
     ''' <returns></returns>
     Public Function fncSQL_DataTable_EXEC(ByVal strSQL As String) As Boolean
         '**  変数宣言
-        Dim arrData_S As New ArrayList  'レコードデータ用
-        Dim lngCNT1 As Integer              '作業用
         Dim drdReader As OracleDataReader
-        lngCNT1 = 0                         'INSERTレコード数
 
         Try
             ''***  SQL READ実行
@@ -698,8 +689,7 @@ Public Class mclsEOSCD
 
 
             '***  SQL EXEC
-            Dim iCnt As Integer '新規件数
-            iCnt = mcmdMate.ExecuteNonQuery() '新規件数 
+            mcmdMate.ExecuteNonQuery()
 
             'コミット
             mtrnOracle.Commit()
@@ -812,8 +802,7 @@ Public Class mclsEOSCD
 
 
             '***  SQL EXEC
-            Dim iCnt As Integer '新規件数
-            iCnt = mcmdMate.ExecuteNonQuery() '新規件数 
+            mcmdMate.ExecuteNonQuery()
 
 
             Return True
