@@ -154,17 +154,17 @@ Public Class mclsEOSCD
         End If
 
         If 0 < dtb.Rows.Count Then
-            Dim sCol(dtb.Rows.Count - 1) As String
-            Dim sColIns(dtb.Rows.Count - 1) As String
-            Dim sColIns1(dtb.Rows.Count - 1) As String
+            Dim sColSelMrg(dtb.Rows.Count - 1) As String
+            Dim sColSelIns(dtb.Rows.Count - 1) As String
+            Dim sColInsMrg(dtb.Rows.Count - 1) As String
             For i = 0 To dtb.Rows.Count - 1
-                sCol(i) = dtb.Rows(i).Item("COL_MRG_SEL").ToString()
-                sColIns1(i) = dtb.Rows(i).Item("COL_MRG_INS").ToString()
-                sColIns(i) = dtb.Rows(i).Item("COL_SEL_INS").ToString()
+                sColSelMrg(i) = dtb.Rows(i).Item("COL_MRG_SEL").ToString()
+                sColInsMrg(i) = dtb.Rows(i).Item("COL_MRG_INS").ToString()
+                sColSelIns(i) = dtb.Rows(i).Item("COL_SEL_INS").ToString()
             Next
-            mstrColNmSyhSelMrg = String.Join(",", sCol)
-            mstrColNmSyhInsMrg = String.Join(",", sColIns1)
-            mstrColNmSyhSeIns = String.Join(",", sColIns)
+            mstrColNmSyhSelMrg = String.Join(",", sColSelMrg)
+            mstrColNmSyhInsMrg = String.Join(",", sColInsMrg)
+            mstrColNmSyhSeIns = String.Join(",", sColSelIns)
         Else
             Return 1
         End If
